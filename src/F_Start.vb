@@ -56,6 +56,7 @@ Public Class F_Start
             End Select
             MessageBox.Show("Fehler: Parameter " + strFehlerParam + " ist falsch. Bitte kontrollieren und ggf. korrigieren.", "WinforstPro NG", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Close()
+            Exit Sub
         End If
 
 
