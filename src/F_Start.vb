@@ -605,7 +605,7 @@ Public Class F_Start
         & vbCrLf & vbTab & "</cac:AccountingSupplierParty>" _
         & vbCrLf & vbTab & "<cac:AccountingCustomerParty>" _
         & vbCrLf & vbTab & vbTab & "<cac:Party>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">Email</cbc:EndpointID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">" & BT49 & "</cbc:EndpointID>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PostalAddress>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:StreetName>" & BT50 & "</cbc:StreetName>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CityName>" & BT52 & "</cbc:CityName>" _
@@ -625,7 +625,7 @@ Public Class F_Start
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyLegalEntity>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:Contact>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Name>" & BT56 & "</cbc:Name>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & BT49 & "</cbc:ElectronicMail>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & BT58 & "</cbc:ElectronicMail>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:Contact>" _
         & vbCrLf & vbTab & vbTab & "</cac:Party>" _
         & vbCrLf & vbTab & "</cac:AccountingCustomerParty>" _

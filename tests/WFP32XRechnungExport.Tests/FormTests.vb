@@ -52,6 +52,8 @@ Public Class FormTests
         Assert.Equal("RE-7", value("cbc:ID"))
         Assert.Equal("2025-05-05", value("cbc:IssueDate"))
         Assert.Equal("Verkäufer GmbH", value("cac:AccountingSupplierParty/cac:Party/cac:PartyLegalEntity/cbc:RegistrationName"))
+        Assert.Equal("k@example.org", value("cac:AccountingCustomerParty/cac:Party/cbc:EndpointID"))
+        Assert.Equal("kontakt@example.org", value("cac:AccountingCustomerParty/cac:Party/cac:Contact/cbc:ElectronicMail"))
         Assert.Equal("352.84", value("cac:TaxTotal/cbc:TaxAmount"))
         Assert.Equal("1857.04", value("cac:TaxTotal/cac:TaxSubtotal/cbc:TaxableAmount"))
         Assert.Equal("1857.04", value("cac:LegalMonetaryTotal/cbc:LineExtensionAmount"))
