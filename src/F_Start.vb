@@ -183,6 +183,7 @@ Public Class F_Start
             Exit Sub
         End Try
         strPdf = System.IO.Path.GetTempPath          'get the user's temp dir
+        strBelegName = GetBelegNummer(param.ID_HEADERRECH())
         strDateiname = strBelegName.Replace("/", "") + ".pdf"   'Dateinamen zusammenstellen
         objExcel.ActiveSheet.ExportAsFixedFormat(Type:=Excel.XlFixedFormatType.xlTypePDF,
         Filename:=strPdf & strDateiname,
@@ -234,7 +235,7 @@ Public Class F_Start
         Data = Me.objSql.Execute(SQLCmd)
         Dim index As Integer
         For index = 0 To Data.Tables(0).Rows.Count - 1 Step 1
-            strReturn = IIf(strReturn = "", Data.Tables(0).Rows(index).Item(0).ToString(), "; " & Data.Tables(0).Rows(index).Item(0).ToString())
+            strReturn = IIf(strReturn = "", Data.Tables(0).Rows(index).Item(0).ToString(), strReturn & "; " & Data.Tables(0).Rows(index).Item(0).ToString())
         Next
         Return strReturn
 
@@ -389,7 +390,8 @@ Public Class F_Start
 
     ''' <summary>
     ''' Builds the complete XML document in memory and offers to save it. If the dialog is cancelled
-    ''' nothing is written, but the status still ends with "Fertig!".
+    ''' nothing is written, but the status still ends with "Fertig!". After an error in reading the
+    ''' invoice nothing is offered.
     ''' </summary>
     Private Sub LoadXRechnung()
         Dim strXRechnung As String
@@ -407,6 +409,7 @@ Public Class F_Start
         ' the tax and monetary totals, which must stand in front of the lines in the document.
         LoadXRechnungPos(ID_HEADERRECH, strTaxToatal, strLegalMonetaryTotal, strXRechnungPos)
         LoadXRechnungHeader(ID_HEADERRECH, strXRechnungHeader, strBelegName)
+        If strXRechnungHeader Is Nothing Or strTaxToatal Is Nothing Then Exit Sub
 
         ' The parts are joined in the order header, TaxTotal, LegalMonetaryTotal, InvoiceLine,
         ' which is the element order the UBL Invoice schema requires. The closing tag ends the
@@ -503,12 +506,12 @@ Public Class F_Start
                 ' Appending "" turns DBNull into an empty string. For the Date targets that string
                 ' is then converted using the current culture, and a value that does not convert
                 ' raises an exception that lands in the Catch below, so the later fields are not
-                ' read.
+                ' read. The optional dates BT7, BT72 and BT9 stay at Date.MinValue when NULL.
                 dtAusgabedatum = reader.GetValue(reader.GetOrdinal("BT2")) & ""
                 BT5 = reader.GetValue(reader.GetOrdinal("BT5")) & ""
-                BT7 = reader.GetValue(reader.GetOrdinal("BT7")) & ""
-                dtLeistungsdatum = reader.GetValue(reader.GetOrdinal("BT72")) & ""
-                dtFaelligkeitsdatum = reader.GetValue(reader.GetOrdinal("BT9")) & ""
+                If Not reader.IsDBNull(reader.GetOrdinal("BT7")) Then BT7 = reader.GetValue(reader.GetOrdinal("BT7")) & ""
+                If Not reader.IsDBNull(reader.GetOrdinal("BT72")) Then dtLeistungsdatum = reader.GetValue(reader.GetOrdinal("BT72")) & ""
+                If Not reader.IsDBNull(reader.GetOrdinal("BT9")) Then dtFaelligkeitsdatum = reader.GetValue(reader.GetOrdinal("BT9")) & ""
                 BT3 = reader.GetValue(reader.GetOrdinal("BT3")) & ""
                 BT20 = reader.GetValue(reader.GetOrdinal("BT20")) & ""
                 BT22 = reader.GetValue(reader.GetOrdinal("BT22")) & ""
@@ -545,87 +548,89 @@ Public Class F_Start
             End While
             reader.Close()
         Catch ex As Exception
-            ' Err.Description holds the same message as ex.Message here. The header is still built
-            ' afterwards from whatever fields were read before the error.
+            ' Err.Description holds the same message as ex.Message here. The reader is closed so
+            ' the shared connection stays usable, and no header is built, so nothing is saved.
             MsgBox("Fehler beim Ausfürhen der Stored Procedure wfp32_RECH_XRECHNUNG_SEL " & vbNewLine & Err.Description)
+            If reader IsNot Nothing Then reader.Close()
+            Exit Sub
         End Try
 
         Me.lbStatus.Text += "Erstelle Beleg " & vbCrLf
         ' Builds everything from the XML declaration and the opening Invoice tag up to
-        ' PaymentTerms. Dates are written as yyyy-MM-dd. Values are inserted without escaping, so
-        ' they must not contain XML markup characters. PaymentMeansCode is always 58, SEPA credit
+        ' PaymentTerms. Dates are written as yyyy-MM-dd. Text values are escaped for XML, so they
+        ' may contain &, < and >. PaymentMeansCode is always 58, SEPA credit
         ' transfer, and the EndpointIDs use scheme EM, an e-mail address.
         strRechHeader = "<?xml version=""1.0"" encoding=""UTF-8""?>" _
         & vbCrLf & vbCrLf _
         & "<Invoice xmlns=""urn:oasis:names:specification:ubl:schema:xsd:Invoice-2"" xmlns:cbc=""urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2"" xmlns:cac=""urn:oasis:names:specification:ubl:schema:xsd:CommonAggregateComponents-2"">" _
         & vbCrLf & vbTab & "<cbc:CustomizationID>urn:cen.eu:en16931:2017#compliant#urn:xeinkauf.de:kosit:xrechnung_3.0</cbc:CustomizationID>" _
         & vbCrLf & vbTab & "<cbc:ProfileID>urn:fdc:peppol.eu:2017:poacc:billing:01:1.0</cbc:ProfileID>" _
-        & vbCrLf & vbTab & "<cbc:ID>" & BT1 & "</cbc:ID>" _
+        & vbCrLf & vbTab & "<cbc:ID>" & SecurityElement.Escape(BT1) & "</cbc:ID>" _
         & vbCrLf & vbTab & "<cbc:IssueDate>" & dtAusgabedatum.ToString("yyyy-MM-dd") & "</cbc:IssueDate>" _
         & vbCrLf & vbTab & "<cbc:DueDate>" & dtFaelligkeitsdatum.ToString("yyyy-MM-dd") & "</cbc:DueDate>" _
-        & vbCrLf & vbTab & "<cbc:InvoiceTypeCode>" & BT3 & "</cbc:InvoiceTypeCode>" _
-        & vbCrLf & vbTab & "<cbc:DocumentCurrencyCode>" & BT5 & "</cbc:DocumentCurrencyCode>" _
-        & vbCrLf & vbTab & "<cbc:BuyerReference>" & BT10 & "</cbc:BuyerReference>" _
+        & vbCrLf & vbTab & "<cbc:InvoiceTypeCode>" & SecurityElement.Escape(BT3) & "</cbc:InvoiceTypeCode>" _
+        & vbCrLf & vbTab & "<cbc:DocumentCurrencyCode>" & SecurityElement.Escape(BT5) & "</cbc:DocumentCurrencyCode>" _
+        & vbCrLf & vbTab & "<cbc:BuyerReference>" & SecurityElement.Escape(BT10) & "</cbc:BuyerReference>" _
         & vbCrLf & vbTab & "<cac:AccountingSupplierParty>" _
         & vbCrLf & vbTab & vbTab & "<cac:Party>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">" & BT34 & "</cbc:EndpointID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">" & SecurityElement.Escape(BT34) & "</cbc:EndpointID>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyIdentification>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>" & BT29 & "</cbc:ID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>" & SecurityElement.Escape(BT29) & "</cbc:ID>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyIdentification>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PostalAddress>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:StreetName>" & BT35 & "</cbc:StreetName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:StreetName>" & SecurityElement.Escape(BT35) & "</cbc:StreetName>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:AdditionalStreetName></cbc:AdditionalStreetName>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CityName>" & BT37 & "</cbc:CityName>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:PostalZone>" & BT38 & "</cbc:PostalZone>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CityName>" & SecurityElement.Escape(BT37) & "</cbc:CityName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:PostalZone>" & SecurityElement.Escape(BT38) & "</cbc:PostalZone>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:Country>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:IdentificationCode>" & BT40 & "</cbc:IdentificationCode>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:IdentificationCode>" & SecurityElement.Escape(BT40) & "</cbc:IdentificationCode>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:Country>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PostalAddress>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyTaxScheme>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & BT31 & "</cbc:CompanyID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & SecurityElement.Escape(BT31) & "</cbc:CompanyID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>VAT</cbc:ID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyTaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyTaxScheme>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & BT32 & "</cbc:CompanyID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & SecurityElement.Escape(BT32) & "</cbc:CompanyID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>!VAT</cbc:ID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyTaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyLegalEntity>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:RegistrationName>" & BT27 & "</cbc:RegistrationName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:RegistrationName>" & SecurityElement.Escape(BT27) & "</cbc:RegistrationName>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyLegalEntity>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:Contact>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Name>" & BT41 & "</cbc:Name>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Telephone>" & BT42 & "</cbc:Telephone>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & BT43 & "</cbc:ElectronicMail>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Name>" & SecurityElement.Escape(BT41) & "</cbc:Name>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Telephone>" & SecurityElement.Escape(BT42) & "</cbc:Telephone>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & SecurityElement.Escape(BT43) & "</cbc:ElectronicMail>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:Contact>" _
         & vbCrLf & vbTab & vbTab & "</cac:Party>" _
         & vbCrLf & vbTab & "</cac:AccountingSupplierParty>" _
         & vbCrLf & vbTab & "<cac:AccountingCustomerParty>" _
         & vbCrLf & vbTab & vbTab & "<cac:Party>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">" & BT49 & "</cbc:EndpointID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:EndpointID schemeID=""EM"">" & SecurityElement.Escape(BT49) & "</cbc:EndpointID>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PostalAddress>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:StreetName>" & BT50 & "</cbc:StreetName>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CityName>" & BT52 & "</cbc:CityName>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:PostalZone>" & BT53 & "</cbc:PostalZone>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:StreetName>" & SecurityElement.Escape(BT50) & "</cbc:StreetName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CityName>" & SecurityElement.Escape(BT52) & "</cbc:CityName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:PostalZone>" & SecurityElement.Escape(BT53) & "</cbc:PostalZone>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:Country>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:IdentificationCode>" & BT55 & "</cbc:IdentificationCode>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:IdentificationCode>" & SecurityElement.Escape(BT55) & "</cbc:IdentificationCode>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:Country>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PostalAddress>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyTaxScheme>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & BT48 & "</cbc:CompanyID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:CompanyID>" & SecurityElement.Escape(BT48) & "</cbc:CompanyID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>VAT</cbc:ID>" _
         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:TaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyTaxScheme>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:PartyLegalEntity>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:RegistrationName>" & BT44 & "</cbc:RegistrationName>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:RegistrationName>" & SecurityElement.Escape(BT44) & "</cbc:RegistrationName>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:PartyLegalEntity>" _
         & vbCrLf & vbTab & vbTab & vbTab & "<cac:Contact>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Name>" & BT56 & "</cbc:Name>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & BT58 & "</cbc:ElectronicMail>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Name>" & SecurityElement.Escape(BT56) & "</cbc:Name>" _
+        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ElectronicMail>" & SecurityElement.Escape(BT58) & "</cbc:ElectronicMail>" _
         & vbCrLf & vbTab & vbTab & vbTab & "</cac:Contact>" _
         & vbCrLf & vbTab & vbTab & "</cac:Party>" _
         & vbCrLf & vbTab & "</cac:AccountingCustomerParty>" _
@@ -634,14 +639,14 @@ Public Class F_Start
         & vbCrLf & vbTab & "</cac:Delivery>" _
         & vbCrLf & vbTab & "<cac:PaymentMeans>" _
         & vbCrLf & vbTab & vbTab & "<cbc:PaymentMeansCode name=""SEPA credit transfer"">58</cbc:PaymentMeansCode>" _
-        & vbCrLf & vbTab & vbTab & "<cbc:PaymentID>" & BT83 & "</cbc:PaymentID>" _
+        & vbCrLf & vbTab & vbTab & "<cbc:PaymentID>" & SecurityElement.Escape(BT83) & "</cbc:PaymentID>" _
         & vbCrLf & vbTab & vbTab & "<cac:PayeeFinancialAccount>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:ID>" & BT84 & "</cbc:ID>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:Name>" & BT85 & "</cbc:Name>" _
+        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:ID>" & SecurityElement.Escape(BT84) & "</cbc:ID>" _
+        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:Name>" & SecurityElement.Escape(BT85) & "</cbc:Name>" _
         & vbCrLf & vbTab & vbTab & "</cac:PayeeFinancialAccount>" _
         & vbCrLf & vbTab & "</cac:PaymentMeans>" _
         & vbCrLf & vbTab & "<cac:PaymentTerms>" _
-        & vbCrLf & vbTab & vbTab & "<cbc:Note>" & BT20 & "</cbc:Note>" _
+        & vbCrLf & vbTab & vbTab & "<cbc:Note>" & SecurityElement.Escape(BT20) & "</cbc:Note>" _
         & vbCrLf & vbTab & "</cac:PaymentTerms>" & vbCrLf
         ' The invoice number becomes the suggested file name in the save dialog.
         strBelegName = BT1
@@ -655,6 +660,8 @@ Public Class F_Start
         Dim dEndbetragUstSumme As Decimal = 0.0
         Dim dEndbetragSumme As Decimal = 0.0
         Dim dSummeNetto As Decimal = 0.0
+        ' Net sum and tax per tax category and rate, keyed "category|rate", e.g. "S|19".
+        Dim dSubtotals As New Dictionary(Of String, Decimal())
         ' Numbering starts at 1, and the same counter fills both the line ID and the
         ' OrderLineReference LineID.
         Dim iPositionLine As Short = 1
@@ -704,37 +711,41 @@ Public Class F_Start
                 BT139 = reader.GetValue(reader.GetOrdinal("BT139")) & ""
 
                 'Summen
-                dEndbetragUstSumme += Math.Round(BT131 * BT152 / 100, 2)
+                ' A line's tax is rounded to the cent in decimal, a half cent up.
+                dEndbetragUstSumme += Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
                 ' The gross total is the net amount plus the per-line rounded tax, so it always
                 ' equals dSummeNetto plus dEndbetragUstSumme. Example at 19 %: lines of 357.04 and
                 ' 1500 give taxes of 67.84 and 285.00, so net is 1857.04, tax is 352.84 and gross
                 ' is 2209.88.
-                dEndbetragSumme = dEndbetragSumme + BT131 + Math.Round(BT131 * BT152 / 100, 2)
+                dEndbetragSumme = dEndbetragSumme + BT131 + Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
                 ' The net sum adds the line amounts exactly as they are read, without rounding.
                 dSummeNetto += BT131
                 Dim dTax As Decimal = BT152
+                If Not dSubtotals.ContainsKey(BT118 & "|" & BT152) Then dSubtotals(BT118 & "|" & BT152) = {0D, 0D}
+                dSubtotals(BT118 & "|" & BT152)(0) += BT131
+                dSubtotals(BT118 & "|" & BT152)(1) += Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
 
                 ' Numbers arrive as culture-formatted strings. Replace turns a decimal comma into
                 ' the dot that XML decimals need, e.g. "357,04" becomes "357.04", which works only
-                ' while the strings carry no thousands separators. Text columns are placed into
-                ' the markup as they are, so they must not contain &, < or > characters.
+                ' while the strings carry no thousands separators. Text columns are escaped for
+                ' XML.
                 ' currencyID is always EUR here.
                 strInvoiceLines = strInvoiceLines &
                         "       <cac:InvoiceLine>" _
                         & vbCrLf & vbTab & vbTab & "        <cbc:ID>" & iPositionLine & "</cbc:ID>" _
-                        & vbCrLf & vbTab & vbTab & "        <cbc:InvoicedQuantity unitCode=""" & BT130 & """>" & BT129.ToString().Replace(",", ".") & "</cbc:InvoicedQuantity>" _
+                        & vbCrLf & vbTab & vbTab & "        <cbc:InvoicedQuantity unitCode=""" & SecurityElement.Escape(BT130) & """>" & BT129.ToString().Replace(",", ".") & "</cbc:InvoicedQuantity>" _
                         & vbCrLf & vbTab & vbTab & "        <cbc:LineExtensionAmount currencyID=""EUR"">" & BT131.ToString().Replace(",", ".") & "</cbc:LineExtensionAmount>" _
                         & vbCrLf & vbTab & vbTab & "        <cac:OrderLineReference>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:LineID>" & iPositionLine & "</cbc:LineID>" _
                         & vbCrLf & vbTab & vbTab & "        </cac:OrderLineReference>" _
                         & vbCrLf & vbTab & vbTab & "        <cac:Item>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:Description>" & BT154 & "</cbc:Description>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:Name>" & BT153 & "</cbc:Name>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:Description>" & SecurityElement.Escape(BT154) & "</cbc:Description>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:Name>" & SecurityElement.Escape(BT153) & "</cbc:Name>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        <cac:SellersItemIdentification>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>" & BT155 & "</cbc:ID>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>" & SecurityElement.Escape(BT155) & "</cbc:ID>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        </cac:SellersItemIdentification>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        <cac:ClassifiedTaxCategory>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>" & BT118 & "</cbc:ID>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>" & SecurityElement.Escape(BT118) & "</cbc:ID>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:Percent>" & BT152.ToString().Replace(",", ".") & "</cbc:Percent>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cac:TaxScheme>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>VAT</cbc:ID>" _
@@ -751,28 +762,34 @@ Public Class F_Start
             End While
             reader.Close()
         Catch ex As Exception
-            ' After an error the totals below still cover only the lines read before it.
+            ' After an error the reader is closed so the shared connection stays usable, and no
+            ' totals are built, so nothing is saved.
             MsgBox("Fehler beim Ausfürhen der Stored Procedure wfp32_RECH_XRECHNUNG_SEL " & vbNewLine & Err.Description)
+            If reader IsNot Nothing Then reader.Close()
+            Exit Sub
         End Try
 
 
-        ' Only one TaxSubtotal is written. Its category and percent are BT118 and BT152 of the
-        ' last line read, while its amounts cover all lines, so the subtotal only matches the
-        ' lines when every line has the same category and rate. With no lines both values stay
-        ' Nothing and these elements are empty.
+        ' One TaxSubtotal is written per tax category and rate, in the order they first occur,
+        ' with the net sum and tax of the lines that carry them. With no lines there is none.
+        Dim strTaxSubtotals As String = ""
+        For Each kvSubtotal In dSubtotals
+            strTaxSubtotals = strTaxSubtotals _
+            & vbCrLf & vbTab & vbTab & "<cac:TaxSubtotal>" _
+            & vbCrLf & vbTab & vbTab & vbTab & "<cbc:TaxableAmount currencyID=""EUR"">" & kvSubtotal.Value(0).ToString().Replace(",", ".") & "</cbc:TaxableAmount>" _
+            & vbCrLf & vbTab & vbTab & vbTab & "<cbc:TaxAmount currencyID=""EUR"">" & kvSubtotal.Value(1).ToString().Replace(",", ".") & "</cbc:TaxAmount>" _
+            & vbCrLf & vbTab & vbTab & vbTab & "<cac:TaxCategory>" _
+            & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>" & SecurityElement.Escape(Split(kvSubtotal.Key, "|")(0)) & "</cbc:ID>" _
+            & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Percent>" & Split(kvSubtotal.Key, "|")(1).Replace(",", ".") & "</cbc:Percent>" _
+            & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:TaxScheme>" _
+            & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>VAT</cbc:ID>" _
+            & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:TaxScheme>" _
+            & vbCrLf & vbTab & vbTab & vbTab & "</cac:TaxCategory>" _
+            & vbCrLf & vbTab & vbTab & "</cac:TaxSubtotal>"
+        Next
         strTaxTotal = vbTab & "<cac:TaxTotal>" _
         & vbCrLf & vbTab & vbTab & "<cbc:TaxAmount currencyID=""EUR"">" & dEndbetragUstSumme.ToString().Replace(",", ".") & "</cbc:TaxAmount>" _
-        & vbCrLf & vbTab & vbTab & "<cac:TaxSubtotal>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:TaxableAmount currencyID=""EUR"">" & dSummeNetto.ToString().Replace(",", ".") & "</cbc:TaxableAmount>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cbc:TaxAmount currencyID=""EUR"">" & dEndbetragUstSumme.ToString().Replace(",", ".") & "</cbc:TaxAmount>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "<cac:TaxCategory>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>" & BT118 & "</cbc:ID>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cbc:Percent>" & BT152.ToString().Replace(",", ".") & "</cbc:Percent>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "<cac:TaxScheme>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "<cbc:ID>VAT</cbc:ID>" _
-        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "</cac:TaxScheme>" _
-        & vbCrLf & vbTab & vbTab & vbTab & "</cac:TaxCategory>" _
-        & vbCrLf & vbTab & vbTab & "</cac:TaxSubtotal>" _
+        & strTaxSubtotals _
         & vbCrLf & vbTab & "</cac:TaxTotal>" & vbCrLf
         'Summen
         strLegalMonetaryTotal = vbTab & "<cac:LegalMonetaryTotal>" _

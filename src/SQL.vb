@@ -8,17 +8,19 @@ Public Class SQL
     Dim param As New Parameter
     Public Function Instance() As SqlConnection
         If myConnection Is Nothing Then
-            ' An open failure is raised outside the Try blocks in Execute and ExecuteCommand.
-            myConnection = New SqlConnection(GetSqlconn)
-            myConnection.Open()
+            ' An open failure is raised outside the Try blocks in Execute and ExecuteCommand. The
+            ' connection is kept only once it is open, so the next call tries again.
+            Dim newConnection As New SqlConnection(GetSqlconn)
+            newConnection.Open()
+            myConnection = newConnection
         End If
         Return myConnection
 
     End Function
 
     ''' <summary>
-    ''' Keeps only recognised keys, matched case-insensitively at each token's start; double quotes
-    ''' are removed first. "Data Source=s;Foo=1" gives "Data
+    ''' Keeps only recognised keys, matched case-insensitively at each trimmed token's start; double
+    ''' quotes are removed first. "Data Source=s; Foo=1" gives "Data
     ''' Source=s;MultipleActiveResultSets=True;Connection Timeout=0".
     ''' </summary>
     Public Function GetSqlconn()
@@ -26,6 +28,7 @@ Public Class SQL
         Dim strConn As String = ""
         Dim arrToken() As String = Split(param.SQL_ConnectionString.Replace(Chr(34), ""), ";")
         For z = 0 To UBound(arrToken)
+            arrToken(z) = Trim(arrToken(z))
             If UCase$(Left$(arrToken(z), 15)) = UCase$("Initial Catalog") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & arrToken(z)
                 Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
@@ -39,8 +42,10 @@ Public Class SQL
                 strConn = strConn & IIf(strConn = "", "", ";") & "Password=" & Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1))
                 Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
             ElseIf UCase$(Left$(arrToken(z), 19)) = UCase$("Integrated Security") Then
-                ' Any Integrated Security value becomes Trusted_Connection=Yes.
-                strConn = strConn & IIf(strConn = "", "", ";") & "Trusted_Connection=Yes"
+                ' False and No keep the SQL login; any other value becomes Trusted_Connection=Yes.
+                If Not {"FALSE", "NO"}.Contains(UCase(Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1)))) Then
+                    strConn = strConn & IIf(strConn = "", "", ";") & "Trusted_Connection=Yes"
+                End If
             ElseIf UCase$(Left$(arrToken(z), 21)) = UCase$("Persist Security Info") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & arrToken(z)
 
@@ -84,10 +89,11 @@ Public Class SQL
 
     Public Function GetDBName()
         GetDBName = ""
-        ' Reads the raw parameter, quotes included. Returns the text after the first "=", or ""
-        ' when there is no Initial Catalog.
+        ' Reads the raw parameter, quotes included, each token trimmed. Returns the text after the
+        ' first "=", or "" when there is no Initial Catalog.
         Dim arrToken() As String = Split(param.SQL_ConnectionString, ";")
         For i = 0 To UBound(arrToken)
+            arrToken(i) = Trim(arrToken(i))
             If UCase$(Left$(arrToken(i), 15)) = UCase$("Initial Catalog") Then
                 GetDBName = Mid(arrToken(i), InStr(arrToken(i), "=") + 1, Len(arrToken(i)) - InStr(arrToken(i), "="))
                 Exit For

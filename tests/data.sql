@@ -1,7 +1,8 @@
--- The tests' own data: invoice 7 with two lines, 357.04 and 1500 net at 19 %, and rows for the lookups.
-INSERT INTO HEADERRECH (ID, R_NAME, BT2, BT3, BT5, BT7, BT9, BT10, BT20, BT27, BT34, BT40, BT44, BT49, BT58, BT72, BT81)
-VALUES (7, 'RE-7', '2025-05-05', '380', 'EUR', '2025-05-05', '2025-05-26', 'LEIT-7', 'Zahlbar sofort',
-    'Verkäufer GmbH', 'v@example.org', 'DE', 'Käufer AG', 'k@example.org', 'kontakt@example.org', '2025-05-09', '58')
+-- The tests' own data: invoice 7 (no tax point date, an ampersand in the seller's name) with two lines,
+-- 357.04 and 1500 net at 19 %, and rows for the lookups.
+INSERT INTO HEADERRECH (ID, R_NAME, BT2, BT3, BT5, BT9, BT10, BT20, BT27, BT34, BT40, BT44, BT49, BT58, BT72, BT81)
+VALUES (7, 'RE-7', '2025-05-05', '380', 'EUR', '2025-05-26', 'LEIT-7', 'Zahlbar sofort',
+    'Verkäufer & Co. GmbH', 'v@example.org', 'DE', 'Käufer AG', 'k@example.org', 'kontakt@example.org', '2025-05-09', '58')
 GO
 INSERT INTO HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT129, BT130, BT131, BT146, BT152, BT153, BT154, BT155)
 VALUES (1, 7, 'S', 10.1, 'HUR', 357.04, 35.35, 19, 'Eins', 'Erste Zeile', 'A1'),

@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Reflection
 Imports System.Xml
@@ -37,13 +38,9 @@ Public Class FormTests
 
     <Fact>
     Public Sub SpeichernSavesTheXRechnungWithTheTotalsOfTheLines()
-        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
-        Dim shown = Answering(Sub() Find(Of Button)(form, "btnSpeichern").PerformClick(), file)
-        Assert.Equal({"RE-7", "Datei erfolgreich gespeichert!"}, shown)
+        Dim xml As XmlDocument = Nothing
+        Assert.Equal({"RE-7", "Datei erfolgreich gespeichert!"}, Speichern(xml))
         Assert.EndsWith("Fertig!", Find(Of Label)(form, "lbStatus").Text)
-        Dim xml As New XmlDocument()
-        xml.Load(file)
-        IO.File.Delete(file)
         Dim names As New XmlNamespaceManager(xml.NameTable)
         names.AddNamespace("i", "urn:oasis:names:specification:ubl:schema:xsd:Invoice-2")
         names.AddNamespace("cbc", "urn:oasis:names:specification:ubl:schema:xsd:CommonBasicComponents-2")
@@ -51,7 +48,7 @@ Public Class FormTests
         Dim value = Function(path As String) xml.SelectSingleNode("/i:Invoice/" & path, names).InnerText
         Assert.Equal("RE-7", value("cbc:ID"))
         Assert.Equal("2025-05-05", value("cbc:IssueDate"))
-        Assert.Equal("Verkäufer GmbH", value("cac:AccountingSupplierParty/cac:Party/cac:PartyLegalEntity/cbc:RegistrationName"))
+        Assert.Equal("Verkäufer & Co. GmbH", value("cac:AccountingSupplierParty/cac:Party/cac:PartyLegalEntity/cbc:RegistrationName"))
         Assert.Equal("k@example.org", value("cac:AccountingCustomerParty/cac:Party/cbc:EndpointID"))
         Assert.Equal("kontakt@example.org", value("cac:AccountingCustomerParty/cac:Party/cac:Contact/cbc:ElectronicMail"))
         Assert.Equal("352.84", value("cac:TaxTotal/cbc:TaxAmount"))
@@ -61,6 +58,47 @@ Public Class FormTests
         Assert.Equal("2209.88", value("cac:LegalMonetaryTotal/cbc:PayableAmount"))
         Dim lines = xml.SelectNodes("/i:Invoice/cac:InvoiceLine/cbc:LineExtensionAmount", names).Cast(Of XmlNode)
         Assert.Equal({"357.04", "1500"}, lines.Select(Function(line) line.InnerText))
+    End Sub
+
+    <Fact>
+    Public Sub SpeichernWritesOneTaxSubtotalPerCategoryAndRate()
+        Dim line As New SqlCommand("insert into HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT131, BT152) values (@id, @invoice, @category, @amount, @rate)")
+        line.Parameters.AddWithValue("@id", 3)
+        line.Parameters.AddWithValue("@invoice", 7)
+        line.Parameters.AddWithValue("@category", "S")
+        line.Parameters.AddWithValue("@amount", 100)
+        line.Parameters.AddWithValue("@rate", 7)
+        Call New SQL().ExecuteCommand(line)
+        Dim xml As XmlDocument = Nothing
+        Try
+            Speichern(xml)
+        Finally
+            line.CommandText = "delete from HEADERRECH_POS where ID = @id"
+            Call New SQL().ExecuteCommand(line)
+        End Try
+        Assert.Equal("359.84", xml.GetElementsByTagName("cac:TaxTotal")(0)("cbc:TaxAmount").InnerText)
+        Dim subtotals = xml.GetElementsByTagName("cac:TaxSubtotal").Cast(Of XmlNode).Select(
+            Function(subtotal) String.Join(" ", subtotal("cac:TaxCategory")("cbc:ID").InnerText, subtotal("cac:TaxCategory")("cbc:Percent").InnerText,
+                                           subtotal("cbc:TaxableAmount").InnerText, subtotal("cbc:TaxAmount").InnerText))
+        Assert.Equal({"S 19 1857.04 352.84", "S 7 100 7"}, subtotals)
+    End Sub
+
+    <Fact>
+    Public Sub ALineWithoutAmountShowsTheErrorAndLeavesTheConnectionUsable()
+        Dim line As New SqlCommand("insert into HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT152) values (@id, @invoice, @category, @rate)")
+        line.Parameters.AddWithValue("@id", 3)
+        line.Parameters.AddWithValue("@invoice", 7)
+        line.Parameters.AddWithValue("@category", "S")
+        line.Parameters.AddWithValue("@rate", 19)
+        Call New SQL().ExecuteCommand(line)
+        Dim shown = Answering(Sub()
+                                  Find(Of Button)(form, "btnSpeichern").PerformClick()
+                                  line.CommandText = "delete from HEADERRECH_POS where ID = @id"
+                                  Call New SQL().ExecuteCommand(line)
+                              End Sub)
+        Assert.StartsWith("Fehler beim Ausfürhen der Stored Procedure", shown(0))
+        Assert.All(shown, Sub(message) Assert.DoesNotContain("DataReader", message))
+        Assert.Equal("RE-7", form.GetBelegNummer(7))
     End Sub
 
     <Fact>
@@ -78,6 +116,16 @@ Public Class FormTests
         Dim shown = Answering(Sub() Find(Of Button)(form, "btnParamInfo").PerformClick())
         Assert.Equal({"Parameter:" & vbCr & "DB: " & Command().Trim("|"c)}, shown)
     End Sub
+
+    ''' <summary>Clicks "Speichern...", saves under a new file name, and returns what the dialogs showed and the saved document.</summary>
+    Private Function Speichern(ByRef xml As XmlDocument) As List(Of String)
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        Dim shown = Answering(Sub() Find(Of Button)(form, "btnSpeichern").PerformClick(), file)
+        xml = New XmlDocument()
+        xml.Load(file)
+        IO.File.Delete(file)
+        Return shown
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()

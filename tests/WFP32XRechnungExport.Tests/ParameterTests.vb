@@ -29,12 +29,17 @@ Public Class ParameterTests
         Dim lines = Probe("|Data Source=srv;Initial Catalog=\""WFP\"";Application Name=x;User ID=sa;Password= geheim ;Persist Security Info=False|wfp.ini|1|")
         Assert.Equal("Data Source=srv;Initial Catalog=WFP;User ID=sa;Password=geheim;Persist Security Info=False;MultipleActiveResultSets=True;Connection Timeout=0", lines(7))
         Assert.Equal("""WFP""", lines(8))
+        lines = Probe("|Data Source=srv; Initial Catalog=WFP; User ID=sa; Password=pw|wfp.ini|1|")
+        Assert.Equal("Data Source=srv;Initial Catalog=WFP;User ID=sa;Password=pw;MultipleActiveResultSets=True;Connection Timeout=0", lines(7))
+        Assert.Equal("WFP", lines(8))
     End Sub
 
     <Fact>
-    Public Sub IntegratedSecurityBecomesTrustedConnection()
+    Public Sub IntegratedSecurityBecomesTrustedConnectionUnlessFalse()
         Dim lines = Probe("|Data Source=srv;Integrated Security=SSPI|wfp.ini|1|")
         Assert.Equal("Data Source=srv;Trusted_Connection=Yes;MultipleActiveResultSets=True;Connection Timeout=0", lines(7))
         Assert.Equal("", lines(8))
+        Assert.Equal("Data Source=srv;User ID=sa;Password=pw;MultipleActiveResultSets=True;Connection Timeout=0",
+            Probe("|Data Source=srv;Integrated Security=false;User ID=sa;Password=pw|wfp.ini|1|")(7))
     End Sub
 End Class

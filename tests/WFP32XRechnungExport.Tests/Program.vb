@@ -9,12 +9,24 @@ Imports Xunit.Runners
 Module Program
     ''' <summary>Set in a child process of the tests: it prints what Parameter and SQL read, then ends.</summary>
     Public Const ProbeVariable As String = "WFP32_PARAMETER_PROBE"
+    ''' <summary>Set in a child process of the tests: it opens the shared connection, waits for a line, then opens it again.</summary>
+    Public Const ReconnectVariable As String = "WFP32_RECONNECT_PROBE"
 
     Function Main() As Integer
         If Environment.GetEnvironmentVariable(ProbeVariable) IsNot Nothing Then
             Dim parameter As New Parameter()
             Console.Write(String.Join(vbLf, parameter.SQL_ConnectionString(), parameter.ini_Path(), parameter.AccessLevel(), parameter.ID_USER(),
                 parameter.ID_HEADERRECH(), parameter.ID_FREI(), parameter.CheckParameter(), New SQL().GetSqlconn(), New SQL().GetDBName()))
+            Return 0
+        End If
+        If Environment.GetEnvironmentVariable(ReconnectVariable) IsNot Nothing Then
+            Try
+                Call New SQL().Instance()
+            Catch ex As Exception
+                Console.WriteLine("failed")
+            End Try
+            Console.ReadLine()
+            Console.Write(New SQL().Instance().State.ToString())
             Return 0
         End If
         Dim passed = 0, failed = 0

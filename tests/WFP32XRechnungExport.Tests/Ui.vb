@@ -41,9 +41,9 @@ Module Ui
         Return shown
     End Function
 
-    ''' <summary>Starts a program with its output redirected.</summary>
+    ''' <summary>Starts a program with its input and output redirected.</summary>
     Function Start(fileName As String, arguments As String, Optional environment As String = Nothing) As Process
-        Dim info As New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Dim info As New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True}
         If environment IsNot Nothing Then info.EnvironmentVariables(environment) = "1"
         Return Process.Start(info)
     End Function
