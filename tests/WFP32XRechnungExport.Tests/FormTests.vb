@@ -62,19 +62,12 @@ Public Class FormTests
 
     <Fact>
     Public Sub SpeichernWritesOneTaxSubtotalPerCategoryAndRate()
-        Dim line As New SqlCommand("insert into HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT131, BT152) values (@id, @invoice, @category, @amount, @rate)")
-        line.Parameters.AddWithValue("@id", 3)
-        line.Parameters.AddWithValue("@invoice", 7)
-        line.Parameters.AddWithValue("@category", "S")
-        line.Parameters.AddWithValue("@amount", 100)
-        line.Parameters.AddWithValue("@rate", 7)
-        Call New SQL().ExecuteCommand(line)
+        Dim removal = AddLine(100, 7)
         Dim xml As XmlDocument = Nothing
         Try
             Speichern(xml)
         Finally
-            line.CommandText = "delete from HEADERRECH_POS where ID = @id"
-            Call New SQL().ExecuteCommand(line)
+            Call New SQL().ExecuteCommand(removal)
         End Try
         Assert.Equal("359.84", xml.GetElementsByTagName("cac:TaxTotal")(0)("cbc:TaxAmount").InnerText)
         Dim subtotals = xml.GetElementsByTagName("cac:TaxSubtotal").Cast(Of XmlNode).Select(
@@ -85,16 +78,10 @@ Public Class FormTests
 
     <Fact>
     Public Sub ALineWithoutAmountShowsTheErrorAndLeavesTheConnectionUsable()
-        Dim line As New SqlCommand("insert into HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT152) values (@id, @invoice, @category, @rate)")
-        line.Parameters.AddWithValue("@id", 3)
-        line.Parameters.AddWithValue("@invoice", 7)
-        line.Parameters.AddWithValue("@category", "S")
-        line.Parameters.AddWithValue("@rate", 19)
-        Call New SQL().ExecuteCommand(line)
+        Dim removal = AddLine(DBNull.Value, 19)
         Dim shown = Answering(Sub()
                                   Find(Of Button)(form, "btnSpeichern").PerformClick()
-                                  line.CommandText = "delete from HEADERRECH_POS where ID = @id"
-                                  Call New SQL().ExecuteCommand(line)
+                                  Call New SQL().ExecuteCommand(removal)
                               End Sub)
         Assert.StartsWith("Fehler beim Ausfürhen der Stored Procedure", shown(0))
         Assert.All(shown, Sub(message) Assert.DoesNotContain("DataReader", message))
@@ -125,6 +112,19 @@ Public Class FormTests
         xml.Load(file)
         IO.File.Delete(file)
         Return shown
+    End Function
+
+    ''' <summary>Adds line 3 of tax category S to invoice 7 and returns the command that removes it.</summary>
+    Private Shared Function AddLine(amount As Object, rate As Integer) As SqlCommand
+        Dim line As New SqlCommand("insert into HEADERRECH_POS (ID, ID_HEADERRECH, BT118, BT131, BT152) values (@id, @invoice, @category, @amount, @rate)")
+        line.Parameters.AddWithValue("@id", 3)
+        line.Parameters.AddWithValue("@invoice", 7)
+        line.Parameters.AddWithValue("@category", "S")
+        line.Parameters.AddWithValue("@amount", amount)
+        line.Parameters.AddWithValue("@rate", rate)
+        Call New SQL().ExecuteCommand(line)
+        line.CommandText = "delete from HEADERRECH_POS where ID = @id"
+        Return line
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
