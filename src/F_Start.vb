@@ -712,18 +712,20 @@ Public Class F_Start
 
                 'Summen
                 ' A line's tax is rounded to the cent in decimal, a half cent up.
-                dEndbetragUstSumme += Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
+                Dim dZeilenUst As Decimal = Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
+                dEndbetragUstSumme += dZeilenUst
                 ' The gross total is the net amount plus the per-line rounded tax, so it always
                 ' equals dSummeNetto plus dEndbetragUstSumme. Example at 19 %: lines of 357.04 and
                 ' 1500 give taxes of 67.84 and 285.00, so net is 1857.04, tax is 352.84 and gross
                 ' is 2209.88.
-                dEndbetragSumme = dEndbetragSumme + BT131 + Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
+                dEndbetragSumme = dEndbetragSumme + BT131 + dZeilenUst
                 ' The net sum adds the line amounts exactly as they are read, without rounding.
                 dSummeNetto += BT131
                 Dim dTax As Decimal = BT152
-                If Not dSubtotals.ContainsKey(BT118 & "|" & BT152) Then dSubtotals(BT118 & "|" & BT152) = {0D, 0D}
-                dSubtotals(BT118 & "|" & BT152)(0) += BT131
-                dSubtotals(BT118 & "|" & BT152)(1) += Math.Round(CDec(BT131) * CDec(BT152) / 100, 2, MidpointRounding.AwayFromZero)
+                Dim strSubtotalKey As String = BT118 & "|" & BT152
+                If Not dSubtotals.ContainsKey(strSubtotalKey) Then dSubtotals(strSubtotalKey) = {0D, 0D}
+                dSubtotals(strSubtotalKey)(0) += BT131
+                dSubtotals(strSubtotalKey)(1) += dZeilenUst
 
                 ' Numbers arrive as culture-formatted strings. Replace turns a decimal comma into
                 ' the dot that XML decimals need, e.g. "357,04" becomes "357.04", which works only
