@@ -31,16 +31,12 @@ Public Class SQL
             arrToken(z) = Trim(arrToken(z))
             If UCase$(Left$(arrToken(z), 15)) = UCase$("Initial Catalog") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & arrToken(z)
-                Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
             ElseIf UCase$(Left$(arrToken(z), 11)) = UCase$("Data Source") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & arrToken(z)
-                Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
             ElseIf UCase$(Left$(arrToken(z), 7)) = UCase$("User ID") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & arrToken(z)
-                Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
             ElseIf UCase$(Left$(arrToken(z), 8)) = UCase$("Password") Then
                 strConn = strConn & IIf(strConn = "", "", ";") & "Password=" & Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1))
-                Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1, Len(arrToken(z)) - InStr(arrToken(z), "=")))
             ElseIf UCase$(Left$(arrToken(z), 19)) = UCase$("Integrated Security") Then
                 ' False and No keep the SQL login; any other value becomes Trusted_Connection=Yes.
                 If Not {"FALSE", "NO"}.Contains(UCase(Trim(Mid(arrToken(z), InStr(arrToken(z), "=") + 1)))) Then
