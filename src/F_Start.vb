@@ -396,7 +396,7 @@ Public Class F_Start
     Private Sub LoadXRechnung()
         Dim strXRechnung As String
         Dim strXRechnungPos As String
-        Dim strTaxToatal As String
+        Dim strTaxTotal As String
         Dim strLegalMonetaryTotal As String
         Dim strXRechnungHeader As String
         Dim strBelegName As String
@@ -407,14 +407,14 @@ Public Class F_Start
 
         ' The lines are read before the header because the same pass over the lines also builds
         ' the tax and monetary totals, which must stand in front of the lines in the document.
-        LoadXRechnungPos(ID_HEADERRECH, strTaxToatal, strLegalMonetaryTotal, strXRechnungPos)
+        LoadXRechnungPos(ID_HEADERRECH, strTaxTotal, strLegalMonetaryTotal, strXRechnungPos)
         LoadXRechnungHeader(ID_HEADERRECH, strXRechnungHeader, strBelegName)
-        If strXRechnungHeader Is Nothing Or strTaxToatal Is Nothing Then Exit Sub
+        If strXRechnungHeader Is Nothing Or strTaxTotal Is Nothing Then Exit Sub
 
         ' The parts are joined in the order header, TaxTotal, LegalMonetaryTotal, InvoiceLine,
         ' which is the element order the UBL Invoice schema requires. The closing tag ends the
         ' Invoice element that the header string opens.
-        strXRechnung = strXRechnungHeader & strTaxToatal & strLegalMonetaryTotal & strXRechnungPos & "</Invoice>"
+        strXRechnung = strXRechnungHeader & strTaxTotal & strLegalMonetaryTotal & strXRechnungPos & "</Invoice>"
         LoadXMLStrings()
         DateiSpeichern(strXRechnung, strBelegName)
         Me.lbStatus.Text += "Fertig!"

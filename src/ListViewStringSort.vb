@@ -10,9 +10,9 @@ Public Class ListViewStringSort
     Private mSortColumn As Integer
     Private mSortOrder As SortOrder
 
-    Sub New(ByVal sortColumn As Integer, ByVal ssortOrder As SortOrder)
+    Sub New(ByVal sortColumn As Integer, ByVal sortOrder As SortOrder)
         mSortColumn = sortColumn
-        mSortOrder = ssortOrder
+        mSortOrder = sortOrder
     End Sub
 
     Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
