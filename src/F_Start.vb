@@ -1,11 +1,9 @@
 Imports System.IO
 Imports System.Xml
 Imports System.Text
-Imports System.Drawing.Printing
 Imports System.Data.SqlClient
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports Outlook = Microsoft.Office.Interop.Outlook
-Imports System.Security.AccessControl
 
 ''' <summary>
 ''' Start form. It checks the start parameters, shows the invoice number, and builds and saves the
@@ -28,7 +26,6 @@ Public Class F_Start
     Public strHeader As String
 
     Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim ds1 As New Data.DataSet
         ' bIsStarting is True only while this handler runs.
         bIsStarting = True
         ' 0 means every parameter passed the check. 1 to 5 name the wrong parameter in the message
@@ -64,7 +61,7 @@ Public Class F_Start
         'Anzeige Beleg 
         Dim strBelegNummer As String = GetBelegNummer(param.ID_HEADERRECH())
         Me.grpBoxBeleg.Text = "Beleg: " + strBelegNummer
-        Me.Text = "WFP32 X-Rechnung Export " + String.Format(" Version {0}.{1}.{2}.{3}", My.Application.Info.Version.Major.ToString(), My.Application.Info.Version.Minor, My.Application.Info.Version.Build, My.Application.Info.Version.Revision)
+        Me.Text = "WFP32 X-Rechnung Export " + String.Format(" Version {0}.{1}.{2}.{3}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build, My.Application.Info.Version.Revision)
 
         Me.lnkPDF24.Text = "PDF24 X-Rechnung prüfen..."
         ' Start 0 and length 26 cover exactly the 26 characters of the label text set on the line
@@ -205,7 +202,7 @@ Public Class F_Start
 
         Try
             If strDateiname <> "" Then
-                iPosition = Int(newMail.Body.Length)
+                iPosition = newMail.Body.Length
                 newMail.Attachments.Add(strFullName, , iPosition, strDisplayName)
             End If
             newMail.Display()
@@ -517,7 +514,6 @@ Public Class F_Start
                 BT22 = reader.GetValue(reader.GetOrdinal("BT22")) & ""
                 BT10 = reader.GetValue(reader.GetOrdinal("BT10")) & ""
                 BT58 = reader.GetValue(reader.GetOrdinal("BT58")) & ""
-                BT29 = reader.GetValue(reader.GetOrdinal("BT29")) & ""
                 BT44 = reader.GetValue(reader.GetOrdinal("BT44")) & ""
                 BT45 = reader.GetValue(reader.GetOrdinal("BT45")) & ""
                 BT46 = reader.GetValue(reader.GetOrdinal("BT46")) & ""
@@ -721,7 +717,6 @@ Public Class F_Start
                 dEndbetragSumme = dEndbetragSumme + BT131 + dZeilenUst
                 ' The net sum adds the line amounts exactly as they are read, without rounding.
                 dSummeNetto += BT131
-                Dim dTax As Decimal = BT152
                 Dim strSubtotalKey As String = BT118 & "|" & BT152
                 If Not dSubtotals.ContainsKey(strSubtotalKey) Then dSubtotals(strSubtotalKey) = {0D, 0D}
                 dSubtotals(strSubtotalKey)(0) += BT131
@@ -735,8 +730,8 @@ Public Class F_Start
                 strInvoiceLines = strInvoiceLines &
                         "       <cac:InvoiceLine>" _
                         & vbCrLf & vbTab & vbTab & "        <cbc:ID>" & iPositionLine & "</cbc:ID>" _
-                        & vbCrLf & vbTab & vbTab & "        <cbc:InvoicedQuantity unitCode=""" & SecurityElement.Escape(BT130) & """>" & BT129.ToString().Replace(",", ".") & "</cbc:InvoicedQuantity>" _
-                        & vbCrLf & vbTab & vbTab & "        <cbc:LineExtensionAmount currencyID=""EUR"">" & BT131.ToString().Replace(",", ".") & "</cbc:LineExtensionAmount>" _
+                        & vbCrLf & vbTab & vbTab & "        <cbc:InvoicedQuantity unitCode=""" & SecurityElement.Escape(BT130) & """>" & BT129.Replace(",", ".") & "</cbc:InvoicedQuantity>" _
+                        & vbCrLf & vbTab & vbTab & "        <cbc:LineExtensionAmount currencyID=""EUR"">" & BT131.Replace(",", ".") & "</cbc:LineExtensionAmount>" _
                         & vbCrLf & vbTab & vbTab & "        <cac:OrderLineReference>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:LineID>" & iPositionLine & "</cbc:LineID>" _
                         & vbCrLf & vbTab & vbTab & "        </cac:OrderLineReference>" _
@@ -748,14 +743,14 @@ Public Class F_Start
                         & vbCrLf & vbTab & vbTab & vbTab & "        </cac:SellersItemIdentification>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        <cac:ClassifiedTaxCategory>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>" & SecurityElement.Escape(BT118) & "</cbc:ID>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:Percent>" & BT152.ToString().Replace(",", ".") & "</cbc:Percent>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cbc:Percent>" & BT152.Replace(",", ".") & "</cbc:Percent>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        <cac:TaxScheme>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & vbTab & "        <cbc:ID>VAT</cbc:ID>" _
                         & vbCrLf & vbTab & vbTab & vbTab & vbTab & "        </cac:TaxScheme>" _
                         & vbCrLf & vbTab & vbTab & vbTab & "        </cac:ClassifiedTaxCategory>" _
                         & vbCrLf & vbTab & vbTab & "        </cac:Item>" _
                         & vbCrLf & vbTab & vbTab & "        <cac:Price>" _
-                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:PriceAmount currencyID=""EUR"">" & BT146.ToString().Replace(",", ".") & "</cbc:PriceAmount>" _
+                        & vbCrLf & vbTab & vbTab & vbTab & "        <cbc:PriceAmount currencyID=""EUR"">" & BT146.Replace(",", ".") & "</cbc:PriceAmount>" _
                         & vbCrLf & vbTab & vbTab & "        </cac:Price>" _
                         & vbCrLf & vbTab & "        </cac:InvoiceLine>" _
                         & vbCrLf & "            "
